@@ -121,6 +121,7 @@ int CreateFileA(const char *path, DWORD access, DWORD share, void *security, DWO
                 if (!open_files[i].handle) {
                     open_files[i].handle = next_handle++;
                     snprintf(open_files[i].path, PATH_LENGTH, "%s", devices[j].path);
+                    report("CreateFile %s = %d", path, open_files[i].handle);
                     return open_files[i].handle;
                 }
     return -1;
