@@ -33,6 +33,7 @@ typedef struct { DWORD dbcc_size, dbcc_devicetype, dbcc_reserved; GUID dbcc_clas
 #define PATH_LENGTH 64
 #define BOARD_VENDOR 0x04CC
 #define BOARD_PRODUCT 0x0801
+#define BOARD_REPORT_LENGTH 4
 #define DMX_CHANNELS 512
 #define HIDP_STATUS_SUCCESS 0x00110000
 #define HIDP_STATUS_INVALID_PREPARSED_DATA 0xC0110001u
@@ -83,16 +84,24 @@ static int attached_devices(struct device *devices)
     return count;
 }
 
+/* The attached device with that path, or NULL. */
+static struct device *attached(const char *path, struct device *found)
+{
+    struct device devices[MAX_DEVICES];
+    int count = attached_devices(devices), j;
+    for (j = 0; path && j < count; j++)
+        if (!strcasecmp(devices[j].path, path))
+            return memcpy(found, &devices[j], sizeof *found);
+    return NULL;
+}
+
 /* The attached device that an open handle refers to, or NULL. */
 static struct device *device_of(int handle, struct device *found)
 {
-    struct device devices[MAX_DEVICES];
-    int count = attached_devices(devices), i, j;
+    int i;
     for (i = 0; i < MAX_OPEN; i++)
         if (open_files[i].handle == handle && handle)
-            for (j = 0; j < count; j++)
-                if (!strcasecmp(devices[j].path, open_files[i].path))
-                    return memcpy(found, &devices[j], sizeof *found);
+            return attached(open_files[i].path, found);
     return NULL;
 }
 
@@ -113,17 +122,17 @@ static int open_count(void)
 
 int CreateFileA(const char *path, DWORD access, DWORD share, void *security, DWORD disposition, DWORD flags, int template_file)
 {
-    struct device devices[MAX_DEVICES];
-    int count = attached_devices(devices), i, j;
-    for (j = 0; path && j < count; j++)
-        if (!strcasecmp(devices[j].path, path))
-            for (i = 0; i < MAX_OPEN; i++)
-                if (!open_files[i].handle) {
-                    open_files[i].handle = next_handle++;
-                    snprintf(open_files[i].path, PATH_LENGTH, "%s", devices[j].path);
-                    report("CreateFile %s = %d", path, open_files[i].handle);
-                    return open_files[i].handle;
-                }
+    struct device d;
+    int i;
+    if (!attached(path, &d))
+        return -1;
+    for (i = 0; i < MAX_OPEN; i++)
+        if (!open_files[i].handle) {
+            open_files[i].handle = next_handle++;
+            snprintf(open_files[i].path, PATH_LENGTH, "%s", d.path);
+            report("CreateFile %s = %d", path, open_files[i].handle);
+            return open_files[i].handle;
+        }
     return -1;
 }
 
@@ -208,8 +217,8 @@ BOOLEAN HidD_GetPreparsedData(int handle, HIDP_CAPS **preparsed)
     caps = calloc(1, sizeof *caps);
     caps->UsagePage = is_board(&d) ? 0xFF00 : 0x01;
     caps->Usage = is_board(&d) ? 0x01 : 0x02;
-    caps->InputReportByteLength = is_board(&d) ? 4 : 5;
-    caps->OutputReportByteLength = is_board(&d) ? 4 : 0;
+    caps->InputReportByteLength = is_board(&d) ? BOARD_REPORT_LENGTH : 5;
+    caps->OutputReportByteLength = is_board(&d) ? BOARD_REPORT_LENGTH : 0;
     *preparsed = caps;
     return 1;
 }
@@ -239,7 +248,7 @@ BOOLEAN HidD_SetOutputReport(int handle, const unsigned char *report_buffer, DWO
 {
     struct device d;
     int channel;
-    if (!device_of(handle, &d) || !is_board(&d) || length != 4 || report_buffer[0] != 0)
+    if (!device_of(handle, &d) || !is_board(&d) || length != BOARD_REPORT_LENGTH || report_buffer[0] != 0)
         return 0;
     channel = report_buffer[1] * 100 + report_buffer[2];
     if (channel < 1 || channel > DMX_CHANNELS)
