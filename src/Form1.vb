@@ -17,8 +17,8 @@ Public Class Form1
     Private DeviceNotificationHandle As IntPtr
     Private ExclusiveAccess As Boolean
     ''' <summary>
-    ''' Handle from the attribute probe in FindTheHid. A value of 0 means it was never set, and
-    ''' Form1_Close skips closing it.
+    ''' Handle from the attribute probe in FindTheHid. A value of 0 means it was never set or was
+    ''' released by a new search, and Form1_Close skips closing it.
     ''' </summary>
     Private HIDHandle As Integer
     Private HIDUsage As String
@@ -143,6 +143,20 @@ Public Class Form1
             Result = False
             MyDeviceDetected = False
 
+            ' The board was found before: release the handles and the notification registration of
+            ' that find before the search opens new ones.
+            If MyDevicePathName <> "" Then
+                FileIOApiDeclarations.CloseHandle(HIDHandle)
+                FileIOApiDeclarations.CloseHandle(ReadHandle)
+                FileIOApiDeclarations.CloseHandle(WriteHandle)
+                MyDeviceManagement.StopReceivingDeviceNotifications(DeviceNotificationHandle)
+                HIDHandle = 0
+                ReadHandle = 0
+                WriteHandle = 0
+                DeviceNotificationHandle = IntPtr.Zero
+                MyDevicePathName = Nothing
+            End If
+
             security_attributes.lpSecurityDescriptor = 0
             security_attributes.bInheritHandle = -1 'TRUE
             security_attributes.nLength = Len(security_attributes)
@@ -220,7 +234,7 @@ Public Class Form1
                             Else
                                 ' Only non-matching handles are closed. The matching one stays
                                 ' open for GetDeviceCapabilities below and is closed when the form
-                                ' closes.
+                                ' closes or the board is searched for again.
                                 MyDeviceDetected = False
                                 'close the handle for that device, and continue looking 
                                 'This isn't the desired device.
