@@ -83,6 +83,11 @@ Public Class Form1
                 ' notification registration and the read handle both succeed.
                 Success = Report.Write(ByteValues, WriteHandle)
 
+                ' A report that the board didn't take is handled as an error.
+                If Success = False Then
+                    Throw New IO.IOException("The DMX512 demoboard did not take the report.")
+                End If
+
             End If
         Catch ex As Exception
             ' HandleException clears MyDeviceDetected, so the timer starts searching for the board
