@@ -67,7 +67,7 @@ Public Class Form1
                 ' Byte(1) to Byte(3) in ByteValues array holds the data to be sent to the device
                 '***************************************************************************
 
-                ByteValues(1) = CByte(CLng(LampNr.Value) \ 100)
+                ByteValues(1) = CByte(LampNr.Value \ 100)
                 ' Lamp numbers 1-512 are split into decimal hundreds and remainder, so byte 1
                 ' ranges 0-5 and byte 2 ranges 0-99. Example: lamp 437 sends 4 and 37.
                 ByteValues(2) = CByte(LampNr.Value Mod 100)
